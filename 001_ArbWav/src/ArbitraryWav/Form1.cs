@@ -163,6 +163,43 @@ namespace ArbitraryWav
 			}
 		}
 
+		private void bttnStart_Click(object sender, EventArgs e)
+		{
+			int freq = 10;
+			int no_const = -5;
+			double dblPi = 3.14159;
+			// 2001 points; the first and the last stay 0.
+			short[] sngwav = new short[2001];
+			try
+			{
+				IAgilentU254xAnalogOut analogOut = driver.AnalogOut;
+
+				analogOut.Enabled["AOut1"] = true;
+				analogOut.Generation.Mode = AgilentU254xAnalogOutModeEnum.AgilentU254xAnalogOutModeArbitrary;
+				analogOut.Arbitrary.SampleRate = 1000;
+				analogOut.Arbitrary.NumberOfStreams = 10;
+
+				listDisplay.Items.Add("Computing Waveform...");
+				long dataResolution = analogOut.DataResolution;
+				for (int i = 1; i < sngwav.Length - 1; i++)
+				{
+					sngwav[i] = (short)Math.Round(Math.Sin(2 * dblPi * freq * i / 14000.0) * 2047 * Math.Exp(no_const * i / 14000.0));
+					if (dataResolution == 12)
+						sngwav[i] = (short)(sngwav[i] >> 4);
+				}
+
+				listDisplay.Items.Add("Downloading Arbitrary...");
+				analogOut.Arbitrary.CreateBlock(sngwav);
+				listDisplay.Items.Add("Download Complete");
+				analogOut.Generation.Start();
+				listDisplay.Items.Add("Start Generation");
+			}
+			catch (Exception excep)
+			{
+				listDisplay.Items.Add("Error : " + excep.Message);
+			}
+		}
+
 		private void bttnStop_Click(object sender, EventArgs e)
 		{
 			try
