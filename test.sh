@@ -13,8 +13,9 @@ runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 passed=0 failed=0
 for project in $tests; do
   name=$(basename "$project"); name=${name%.*}
-  summary=$(mono "$runner" "$(dirname "$project")/bin/Debug/net48/$name.dll" -noappdomain -parallel none 2>&1 \
-    | tee /dev/stderr | grep -o "Total: [0-9]*, Errors: [0-9]*, Failed: [0-9]*, Skipped: [0-9]*")
+  output=$(mono "$runner" "$(dirname "$project")/bin/Debug/net48/$name.dll" -noappdomain -parallel none 2>&1)
+  echo "$output" >&2
+  summary=$(echo "$output" | grep -o "Total: [0-9]*, Errors: [0-9]*, Failed: [0-9]*, Skipped: [0-9]*")
   if [ -z "$summary" ]; then failed=$((failed + 1)); continue; fi
   read -r total errors fails skipped <<<"$(echo "$summary" | tr -dc '0-9 ' | tr -s ' ')"
   passed=$((passed + total - errors - fails - skipped))
