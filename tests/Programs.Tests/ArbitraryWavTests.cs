@@ -11,14 +11,7 @@ namespace Programs.Tests
 		[Fact]
 		public void ConnectShowsTheIdAndDisconnectGoesBack()
 		{
-			Click("bttnConnect");
-			Assert.Equal(new[] { "Vendor 0x0957 Model 0x1718 (TW46506011) 1.0 (simulated)" }, Lines("listDisplay"));
-			Assert.False(Find("textAddr").Enabled);
-
-			Click("bttnConnect");
-			Assert.Equal("Connect", Find("bttnConnect").Text);
-			Assert.True(Find("textAddr").Enabled);
-			Assert.False(Find("bttnStart").Enabled);
+			AssertConnectAndDisconnect("Vendor 0x0957 Model 0x1718 (TW46506011) 1.0 (simulated)", "textAddr", "listDisplay", "bttnStart");
 		}
 
 		[Fact]
@@ -49,13 +42,7 @@ namespace Programs.Tests
 			Click("bttnStart");
 			Assert.StartsWith("Error : ", Lines("listDisplay").Last());
 
-			foreach (string address in new[] { "", "USB0::2391::TW46506011::INSTR" })
-			{
-				Find("textAddr").Text = address;
-				Click("bttnConnect");
-				Assert.StartsWith("Error in Initialization : ", Lines("listDisplay").Last());
-				Assert.Equal("Connect", Find("bttnConnect").Text);
-			}
+			AssertBadAddressesShowErrors("textAddr", "listDisplay");
 		}
 	}
 }

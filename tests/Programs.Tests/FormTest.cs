@@ -2,6 +2,7 @@ using System;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
+using Xunit;
 
 namespace Programs.Tests
 {
@@ -39,6 +40,32 @@ namespace Programs.Tests
 		protected string[] Lines(string listName)
 		{
 			return ((ListBox)Find(listName)).Items.Cast<string>().ToArray();
+		}
+
+		// Connect shows the instrument's ID alone and locks the address box; Disconnect unlocks it
+		// and disables the job's button.
+		protected void AssertConnectAndDisconnect(string id, string addressBox, string listName, string jobButton)
+		{
+			Click("bttnConnect");
+			Assert.Equal(new[] { id }, Lines(listName));
+			Assert.False(Find(addressBox).Enabled);
+
+			Click("bttnConnect");
+			Assert.Equal("Connect", Find("bttnConnect").Text);
+			Assert.True(Find(addressBox).Enabled);
+			Assert.False(Find(jobButton).Enabled);
+		}
+
+		// An empty or a malformed address shows the driver's error, and the form stays disconnected.
+		protected void AssertBadAddressesShowErrors(string addressBox, string listName)
+		{
+			foreach (string address in new[] { "", "USB0::2391::TW46505507::INSTR" })
+			{
+				Find(addressBox).Text = address;
+				Click("bttnConnect");
+				Assert.StartsWith("Error in Initialization : ", Lines(listName).Last());
+				Assert.Equal("Connect", Find("bttnConnect").Text);
+			}
 		}
 	}
 }

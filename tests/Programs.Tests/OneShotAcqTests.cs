@@ -10,14 +10,7 @@ namespace Programs.Tests
 		[Fact]
 		public void ConnectShowsTheIdAndDisconnectGoesBack()
 		{
-			Click("bttnConnect");
-			Assert.Equal(new[] { "Vendor 0x0957 Model 0x1618 (TW46505507) 1.0 (simulated)" }, Lines("listDisplay"));
-			Assert.False(Find("textAddr").Enabled);
-
-			Click("bttnConnect");
-			Assert.Equal("Connect", Find("bttnConnect").Text);
-			Assert.True(Find("textAddr").Enabled);
-			Assert.False(Find("bttnRun").Enabled);
+			AssertConnectAndDisconnect("Vendor 0x0957 Model 0x1618 (TW46505507) 1.0 (simulated)", "textAddr", "listDisplay", "bttnRun");
 		}
 
 		[Fact]
@@ -34,13 +27,7 @@ namespace Programs.Tests
 			Click("bttnRun");
 			Assert.StartsWith("Error in Initialization : ", Lines("listDisplay").Last());
 
-			foreach (string address in new[] { "", "USB0::2391::TW46505507::INSTR" })
-			{
-				Find("textAddr").Text = address;
-				Click("bttnConnect");
-				Assert.StartsWith("Error in Initialization : ", Lines("listDisplay").Last());
-				Assert.Equal("Connect", Find("bttnConnect").Text);
-			}
+			AssertBadAddressesShowErrors("textAddr", "listDisplay");
 		}
 	}
 }

@@ -10,14 +10,7 @@ namespace Programs.Tests
 		[Fact]
 		public void ConnectShowsTheIdAndDisconnectGoesBack()
 		{
-			Click("bttnConnect");
-			Assert.Equal(new[] { "Vendor 0x0957 Model 0x1618 (TW46505507) 1.0 (simulated)" }, Lines("listDisp"));
-			Assert.False(Find("txtAddr").Enabled);
-
-			Click("bttnConnect");
-			Assert.Equal("Connect", Find("bttnConnect").Text);
-			Assert.True(Find("txtAddr").Enabled);
-			Assert.False(Find("bttnAct1").Enabled);
+			AssertConnectAndDisconnect("Vendor 0x0957 Model 0x1618 (TW46505507) 1.0 (simulated)", "txtAddr", "listDisp", "bttnAct1");
 		}
 
 		[Fact]
@@ -39,13 +32,7 @@ namespace Programs.Tests
 			Click("bttnAct1");
 			Assert.StartsWith("Error in Initialization : ", Lines("listDisp").Last());
 
-			foreach (string address in new[] { "", "USB0::2391::TW46505507::INSTR" })
-			{
-				Find("txtAddr").Text = address;
-				Click("bttnConnect");
-				Assert.StartsWith("Error in Initialization : ", Lines("listDisp").Last());
-				Assert.Equal("Connect", Find("bttnConnect").Text);
-			}
+			AssertBadAddressesShowErrors("txtAddr", "listDisp");
 		}
 	}
 }
