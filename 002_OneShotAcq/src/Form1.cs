@@ -43,6 +43,7 @@ namespace OneShotAcq
 		{
 			if( disposing )
 			{
+				if(Connected) driver.Close();
 				if(components != null) components.Dispose();
 			}
 			base.Dispose( disposing );
@@ -99,6 +100,7 @@ namespace OneShotAcq
 			// 
 			// bttnRun
 			// 
+			this.bttnRun.Enabled = false;
 			this.bttnRun.Location = new System.Drawing.Point(384, 80);
 			this.bttnRun.Name = "bttnRun";
 			this.bttnRun.TabIndex = 2;

@@ -34,6 +34,11 @@ namespace StdWav
 		{
 			if( disposing )
 			{
+				if(Connected)
+				{
+					driver.Generation.Stop();
+					driver.Close();
+				}
 				if(components != null)
 					components.Dispose();
 			}
@@ -91,6 +96,7 @@ namespace StdWav
 			// 
 			// bttnAct1
 			// 
+			this.bttnAct1.Enabled = false;
 			this.bttnAct1.Location = new System.Drawing.Point(376, 64);
 			this.bttnAct1.Name = "bttnAct1";
 			this.bttnAct1.TabIndex = 2;
@@ -99,6 +105,7 @@ namespace StdWav
 			// 
 			// bttnAct2
 			// 
+			this.bttnAct2.Enabled = false;
 			this.bttnAct2.Location = new System.Drawing.Point(376, 112);
 			this.bttnAct2.Name = "bttnAct2";
 			this.bttnAct2.TabIndex = 3;

@@ -65,9 +65,8 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub RunBeforeConnectAndBadAddressesShowErrors()
-        Click("bttnAct1")
-        Assert.StartsWith("Error : ", Lines.Last())
+    Public Sub RunIsOffBeforeConnectAndBadAddressesShowErrors()
+        Assert.False(Find("bttnAct1").Enabled)
 
         For Each address In {"", "USB0::2391::TW46505507::INSTR"}
             Find("txtAddr").Text = address

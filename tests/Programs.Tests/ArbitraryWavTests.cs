@@ -37,10 +37,9 @@ namespace Programs.Tests
 		}
 
 		[Fact]
-		public void StartBeforeConnectAndBadAddressesShowErrors()
+		public void StartIsOffBeforeConnectAndBadAddressesShowErrors()
 		{
-			Click("bttnStart");
-			Assert.StartsWith("Error : ", Lines("listDisplay").Last());
+			Assert.False(Find("bttnStart").Enabled);
 
 			AssertBadAddressesShowErrors("textAddr", "listDisplay");
 		}

@@ -22,10 +22,9 @@ namespace Programs.Tests
 		}
 
 		[Fact]
-		public void RunBeforeConnectAndBadAddressesShowErrors()
+		public void RunIsOffBeforeConnectAndBadAddressesShowErrors()
 		{
-			Click("bttnRun");
-			Assert.StartsWith("Error in Initialization : ", Lines("listDisplay").Last());
+			Assert.False(Find("bttnRun").Enabled);
 
 			AssertBadAddressesShowErrors("textAddr", "listDisplay");
 		}

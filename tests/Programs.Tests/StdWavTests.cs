@@ -27,10 +27,9 @@ namespace Programs.Tests
 		}
 
 		[Fact]
-		public void RunBeforeConnectAndBadAddressesShowErrors()
+		public void RunIsOffBeforeConnectAndBadAddressesShowErrors()
 		{
-			Click("bttnAct1");
-			Assert.StartsWith("Error in Initialization : ", Lines("listDisp").Last());
+			Assert.False(Find("bttnAct1").Enabled);
 
 			AssertBadAddressesShowErrors("txtAddr", "listDisp");
 		}

@@ -9,6 +9,10 @@ Namespace ArbWav
         'Form overrides dispose to clean up the component list.
         Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
             If disposing Then
+                If Connected Then
+                    Driver.Generation.Stop()
+                    Driver.Close()
+                End If
                 If Not (components Is Nothing) Then
                     components.Dispose()
                 End If
@@ -72,6 +76,7 @@ Namespace ArbWav
             '
             'bttnAct1
             '
+            Me.bttnAct1.Enabled = False
             Me.bttnAct1.Location = New System.Drawing.Point(344, 64)
             Me.bttnAct1.Name = "bttnAct1"
             Me.bttnAct1.TabIndex = 2
@@ -79,6 +84,7 @@ Namespace ArbWav
             '
             'bttnAct2
             '
+            Me.bttnAct2.Enabled = False
             Me.bttnAct2.Location = New System.Drawing.Point(344, 112)
             Me.bttnAct2.Name = "bttnAct2"
             Me.bttnAct2.TabIndex = 3

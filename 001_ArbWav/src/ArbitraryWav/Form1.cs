@@ -24,6 +24,11 @@ namespace ArbitraryWav
 		{
 			if( disposing )
 			{
+				if(Connected)
+				{
+					driver.Generation.Stop();
+					driver.Close();
+				}
 				if(components != null)
 				{
 					components.Dispose();
@@ -79,6 +84,7 @@ namespace ArbitraryWav
 			// 
 			// bttnStart
 			// 
+			this.bttnStart.Enabled = false;
 			this.bttnStart.Location = new Point(296, 88);
 			this.bttnStart.Name = "bttnStart";
 			this.bttnStart.TabIndex = 2;
@@ -87,6 +93,7 @@ namespace ArbitraryWav
 			// 
 			// bttnStop
 			// 
+			this.bttnStop.Enabled = false;
 			this.bttnStop.Location = new Point(296, 136);
 			this.bttnStop.Name = "bttnStop";
 			this.bttnStop.TabIndex = 3;
