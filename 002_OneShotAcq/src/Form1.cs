@@ -183,11 +183,9 @@ namespace OneShotAcq
 		{
 			try
 			{
-				short[] arr;
-				short[] test = new short[1] { 0 };
 				// Fetch takes the array by ref so it can hand back a different-sized array; the
 				// count shown is read from the array after the call.
-				arr = test;
+				short[] arr = new short[1] { 0 };
 
 				//apply settings
 				driver.AnalogIn.Channels["AIn4"].Enabled = true;
