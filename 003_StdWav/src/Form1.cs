@@ -216,20 +216,20 @@ namespace StdWav
 		}
 		private string GetInstrumentID()
 		{
-			string model;
+			string idString;
 
 			try
 			{
-				model = driver.Identity.InstrumentManufacturer;
-				model += " ";
-				model += driver.Identity.InstrumentModel;
-				model += " ";
-				model += driver.Identity.InstrumentFirmwareRevision;
+				idString = driver.Identity.InstrumentManufacturer;
+				idString += " ";
+				idString += driver.Identity.InstrumentModel;
+				idString += " ";
+				idString += driver.Identity.InstrumentFirmwareRevision;
 			
 				// Concatenation with " " never yields null, so this branch always returns the
 				// built string.
-				if(model != null)
-					return model;
+				if(idString != null)
+					return idString;
 				else
 					return "Error : Could not read the ID of instrument";
 			}

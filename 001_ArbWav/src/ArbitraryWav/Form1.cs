@@ -225,14 +225,14 @@ namespace ArbitraryWav
         {
             try
             {
-                string str = driver.Identity.InstrumentManufacturer;
-                str += " ";
-                str += driver.Identity.InstrumentModel;
-                str += " ";
-                str += driver.Identity.InstrumentFirmwareRevision;
+                string idString = driver.Identity.InstrumentManufacturer;
+                idString += " ";
+                idString += driver.Identity.InstrumentModel;
+                idString += " ";
+                idString += driver.Identity.InstrumentFirmwareRevision;
 
-                if (str != null)
-                    return str;
+                if (idString != null)
+                    return idString;
                 else
                     return "Error : Could not read the ID of instrument";
             }
