@@ -43,8 +43,8 @@ namespace Programs.Tests
 		}
 
 		// Connect shows the instrument's ID alone and locks the address box; Disconnect unlocks it
-		// and disables the job's button.
-		protected void AssertConnectAndDisconnect(string id, string addressBox, string listName, string jobButton)
+		// and disables its Run or Start button.
+		protected void AssertConnectAndDisconnect(string id, string addressBox, string listName, string actionButton)
 		{
 			Click("bttnConnect");
 			Assert.Equal(new[] { id }, Lines(listName));
@@ -53,7 +53,7 @@ namespace Programs.Tests
 			Click("bttnConnect");
 			Assert.Equal("Connect", Find("bttnConnect").Text);
 			Assert.True(Find(addressBox).Enabled);
-			Assert.False(Find(jobButton).Enabled);
+			Assert.False(Find(actionButton).Enabled);
 		}
 
 		// An empty or a malformed address shows the driver's error, and the form stays disconnected.
